@@ -415,6 +415,9 @@ Public Class frmMain
                 ' The flag is cleared so that a later Exit from the menu is not turned into a
                 ' hide.
                 _closeClick = False
+            Else
+                ' The tray icon goes with the program; left to its finalizer, it keeps Mono from ending.
+                NotifyIcon1.Dispose()
             End If
 
         Catch ex As Exception
