@@ -103,8 +103,9 @@ Public Class frmMain
                     If strExtension.ToLower = ".lnk" Then
                         ' InStrRev is 1-based and Substring is 0-based, so this keeps the part
                         ' after the last backslash. For "C:\a\b.lnk", InStrRev gives 5 and
-                        ' Substring(5) gives "b.lnk".
-                        strLinkFileName = strSingleFilePath.Trim.Substring(InStrRev(strSingleFilePath.Trim, "\"))
+                        ' Substring(5) gives "b.lnk". Mono hands dropped paths over with slashes,
+                        ' which count as backslashes here.
+                        strLinkFileName = strSingleFilePath.Trim.Substring(InStrRev(strSingleFilePath.Trim.Replace("/", "\"), "\"))
                         ' The link is copied into Common.lnkPath under an 18-character timestamp
                         ' prefix (dd 2 + MM 2 + yyyy 4 + hh 2 + mm 2 + ss 2 + ffff 4). PlaceIcon
                         ' strips exactly 18 characters from .lnk display names, so the two must

@@ -31,8 +31,8 @@ Friend Module Harness
     End Function
 
     Friend Sub CleanUp()
-        For Each folder In {"ini", "lnk"}
-            If Directory.Exists(Path.Combine(AppDir, folder)) Then Directory.Delete(Path.Combine(AppDir, folder), True)
+        For Each name In {"ini", "lnk"}
+            If Directory.Exists(Path.Combine(AppDir, name)) Then Directory.Delete(Path.Combine(AppDir, name), True)
         Next
     End Sub
 
@@ -76,4 +76,35 @@ Friend Module Harness
     Friend Sub Click(box As Form, text As String)
         box.Controls.OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = text).PerformClick()
     End Sub
+End Module
+
+''' <summary>
+''' Files for bookmarks in a fresh folder. A name ending in .sh is a program: started, it appends
+''' its path to the log, one line each.
+''' </summary>
+Friend Module Desktop
+    Friend ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "kibookmark-tests")
+    Friend ReadOnly StartLog As String = Path.Combine(Folder, "started.log")
+
+    Friend Function NewFiles(ParamArray names() As String) As String()
+        If Directory.Exists(Folder) Then Directory.Delete(Folder, True)
+        Directory.CreateDirectory(Folder)
+        Dim files = names.Select(Function(n) Path.Combine(Folder, n)).ToArray()
+        For Each name In files
+            File.WriteAllText(name, "#!/bin/sh" & vbLf & "echo ""$0"" >> '" & StartLog & "'" & vbLf)
+            If name.EndsWith(".sh") Then Process.Start("chmod", "+x """ & name & """").WaitForExit()
+        Next
+        Return files
+    End Function
+
+    ''' <summary>
+    ''' The programs started so far, waiting a little for them to run.
+    ''' </summary>
+    Friend Function Started(Optional count As Integer = 1) As String()
+        For i = 1 To 50
+            If File.Exists(StartLog) AndAlso File.ReadAllLines(StartLog).Length >= count Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Return If(File.Exists(StartLog), File.ReadAllLines(StartLog), {})
+    End Function
 End Module

@@ -7,6 +7,7 @@ Public Class StartTests
         Assert.Equal({"Work", "Games", "Customise"}, TabNames(main))
         Assert.True(Directory.Exists(Path.Combine(AppDir, "ini")))
         Assert.True(Directory.Exists(Path.Combine(AppDir, "lnk")))
+        Assert.Equal(16, main.btnUp.Image.Width)
         main.mnuFileExit.PerformClick()
     End Sub
 
