@@ -26,7 +26,7 @@ Public Class frmMain
     Private mstrNewTabName As String
     Private blnStartup As Boolean = False
     Private _closeClick As Boolean
-    Public Const SC_CLOSE As Integer = &HF020
+    Public Const SC_CLOSE As Integer = &HF060
     Public Const WM_SYSCOMMAND As Integer = &H112
     Private WithEvents frmAdd As frmAddEdit
 
@@ -475,7 +475,9 @@ Public Class frmMain
         Dim blnTaskDone As Boolean = True
         Try
             If PrevInstance() = blnTaskDone Then
-                Application.Exit()
+                ' The running copy keeps the tray; this one ends at once, before anything is loaded.
+                NotifyIcon1.Dispose()
+                End
             End If
             Common.InitApp()
             InitMain()
