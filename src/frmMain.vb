@@ -780,7 +780,9 @@ Public Class frmMain
                 Next
                 objTmpTab(lvwTabs.Items.Count) = tbpAdmin
                 ' Every page is removed, the settings tab included, before the new order is added
-                ' back in one AddRange.
+                ' back in one AddRange. Focus leaves the pages first: Mono fails to move it away
+                ' from a page while the page is being removed.
+                tbcMain.Focus()
                 For intCtr1 = tbcMain.TabCount - 1 To 0 Step -1
                     tbcMain.TabPages.RemoveAt(intCtr1)
                 Next

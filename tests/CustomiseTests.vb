@@ -38,6 +38,8 @@ Public Class CustomiseTests
         main.btnAdd.PerformClick()
         Assert.Equal({"Work", "Music"}, ListNames(main))
         Assert.True(main.btnApply.Enabled)
+        ' A click leaves the focus on Apply, inside the settings tab that Apply rebuilds.
+        main.ActiveControl = main.btnApply
         main.btnApply.PerformClick()
         Assert.Equal({"Work", "Music", "Customise"}, TabNames(main))
         Assert.False(main.btnApply.Enabled)
