@@ -863,6 +863,9 @@ Public Class frmMain
 
     Private Sub ShowFormDialog(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.Show()
+        ' Mono shows the form minimized, as the designer starts it; once that has taken effect,
+        ' the form is restored.
+        Application.DoEvents()
         Me.WindowState = FormWindowState.Normal
     End Sub
 

@@ -7,13 +7,16 @@ Public Class CloseTests
     Private Const WM_CLOSE As Integer = &H10
 
     <Fact>
-    Public Sub CloseButtonHidesToTheTrayAndExitCloses()
+    Public Sub CloseButtonHidesToTheTrayOpenBringsItBackAndExitCloses()
         Dim main = StartMain(TabXml("Work"))
         ' What Mono hands the form for the title bar's close button.
         Send(main, WM_SYSCOMMAND, &HF060)
         Send(main, WM_CLOSE, 0)
         Assert.False(main.Visible)
         Assert.False(main.IsDisposed)
+        main.NotifyIcon1.ContextMenu.MenuItems(0).PerformClick()
+        Assert.True(main.Visible)
+        Assert.Equal(FormWindowState.Normal, main.WindowState)
         main.mnuFileExit.PerformClick()
         Assert.True(main.IsDisposed)
     End Sub
