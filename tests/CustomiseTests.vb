@@ -82,6 +82,7 @@ Public Class CustomiseTests
         main.btnRemove.PerformClick()
         Assert.Equal({"Work", "Games"}, ListNames(main))
         Assert.True(main.lvwTabs.Items(1).Selected)
+        main.ActiveControl = main.btnApply
         main.btnApply.PerformClick()
         Assert.Equal({"Work", "Games", "Customise"}, TabNames(main))
         main.mnuFileExit.PerformClick()
