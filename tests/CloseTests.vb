@@ -62,9 +62,6 @@ Public Class CloseTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         CleanUp()
-        For Each name In {"ini", "lnk"}
-            Dim folder = Path.Combine(Path.GetDirectoryName(GetType(frmMain).Assembly.Location), name)
-            If Directory.Exists(folder) Then Directory.Delete(folder, True)
-        Next
+        CleanUp(Path.GetDirectoryName(GetType(frmMain).Assembly.Location))
     End Sub
 End Class

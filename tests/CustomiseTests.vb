@@ -101,8 +101,7 @@ Public Class CustomiseTests
             Dim boxes = OnModal(Sub(box) Click(box, reply))
             main.mnuFileExit.PerformClick()
             Assert.Equal({"Do you want to apply the changes you have made?"}, boxes)
-            main = New frmMain
-            main.Show()
+            main = Restart()
             main.tbcMain.SelectedTab = main.tbpAdmin
         Next
         Assert.Equal({"Games", "Work", "Customise"}, TabNames(main))
@@ -120,8 +119,7 @@ Public Class CustomiseTests
         Assert.Equal(Application.ExecutablePath, Registry.CurrentUser.OpenSubKey(RunKey).GetValue(Product))
         main.mnuFileExit.PerformClick()
         Assert.Contains("<Startup>True</Startup>", File.ReadAllText(Path.Combine(AppDir, "ini", "tab.xml")))
-        main = New frmMain
-        main.Show()
+        main = Restart()
         main.tbcMain.SelectedTab = main.tbpAdmin
         Assert.True(main.chkStartup.Checked)
         main.chkStartup.Checked = False

@@ -17,6 +17,13 @@ Friend Module Harness
         Directory.CreateDirectory(Path.Combine(AppDir, "ini"))
         If tabXml IsNot Nothing Then File.WriteAllText(Path.Combine(AppDir, "ini", "tab.xml"), tabXml)
         If detailsXml IsNot Nothing Then File.WriteAllText(Path.Combine(AppDir, "ini", "details.xml"), detailsXml)
+        Return Restart()
+    End Function
+
+    ''' <summary>
+    ''' Starts frmMain again on what the last run left.
+    ''' </summary>
+    Friend Function Restart() As frmMain
         Dim main As New frmMain
         main.Show()
         Return main
@@ -30,9 +37,10 @@ Friend Module Harness
         Return "<Programs>" & String.Concat(paths.Select(Function(p) "<Path TabIndex=""0"">" & p & "</Path>")) & "</Programs>"
     End Function
 
-    Friend Sub CleanUp()
+    Friend Sub CleanUp(Optional programDir As String = Nothing)
         For Each name In {"ini", "lnk"}
-            If Directory.Exists(Path.Combine(AppDir, name)) Then Directory.Delete(Path.Combine(AppDir, name), True)
+            Dim made = Path.Combine(If(programDir, AppDir), name)
+            If Directory.Exists(made) Then Directory.Delete(made, True)
         Next
     End Sub
 
