@@ -101,6 +101,7 @@ Friend Module Common
             If blnSet = True Then
                 ky.SetValue(strAppname, strExe)
             End If
+            ky.Close()
         End If
     End Sub
 

@@ -215,6 +215,7 @@ Public Class frmMain
                     decCumulative = decCumulative + decCharWidth
                 End If
             Next
+            gfxGraphics.Dispose()
             ctrlText.Text = sbTextBuilder.ToString
 
             ctrlText.Location = New Point(mCurrentLeft, ctrlIcon.Top + ctrlIcon.Height)
@@ -366,6 +367,8 @@ Public Class frmMain
                                         objtab.Controls.Remove(CType(sender, System.Windows.Forms.TextBox))
                                         ' The shortcut will get removed from the special folder only if it is in the special folder
                                         DeleteLink(CType(sender, System.Windows.Forms.TextBox).Tag.ToString.Trim)
+                                        objControl.Dispose()
+                                        CType(sender, System.Windows.Forms.TextBox).Dispose()
                                         ' The details must be saved before RepopulateIcons,
                                         ' because it rebuilds the tab from the stored details, not
                                         ' from the controls on screen. Rebuilding also closes the
@@ -451,7 +454,10 @@ Public Class frmMain
             objTagContents.TIndex = tbcMain.TabPages(TabIndex).Text.Trim & TabIndex
 
             If Not tmpIconDetails Is Nothing Then
-                tbcMain.TabPages(TabIndex).Controls.Clear()
+                ' Disposing each control also takes it off the page.
+                Do While tbcMain.TabPages(TabIndex).Controls.Count > 0
+                    tbcMain.TabPages(TabIndex).Controls(0).Dispose()
+                Loop
                 tbcMain.TabPages(TabIndex).Tag = objTagContents
                 For intCtr = 0 To UBound(tmpIconDetails)
                     If tmpIconDetails(intCtr).TabIndex = TabIndex Then

@@ -36,15 +36,22 @@ Public Class CloseTests
         NewFiles()
         File.Copy("/usr/bin/mono-sgen", runtime)
         Process.Start("chmod", "+x """ & runtime & """").WaitForExit()
+        Dim programDir = Path.GetDirectoryName(GetType(frmMain).Assembly.Location)
+        Directory.CreateDirectory(Path.Combine(programDir, "ini"))
+        File.WriteAllText(Path.Combine(programDir, "ini", "tab.xml"), TabXml("Work"))
+        File.WriteAllText(Path.Combine(programDir, "ini", "details.xml"), DetailsXml(runtime))
         Dim info As New ProcessStartInfo(runtime, """" & GetType(frmMain).Assembly.Location & """") With {.UseShellExecute = False}
         Using first = Process.Start(info)
             Try
                 For i = 1 To 100
-                    If Directory.Exists(Path.Combine(Path.GetDirectoryName(GetType(frmMain).Assembly.Location), "lnk")) Then Exit For
+                    If Directory.Exists(Path.Combine(programDir, "lnk")) Then Exit For
                     Threading.Thread.Sleep(100)
                 Next
                 Using second = Process.Start(info)
                     Assert.True(second.WaitForExit(30000))
+                    ' The second copy leaves the stored bookmarks as they were.
+                    Assert.Equal(TabXml("Work"), File.ReadAllText(Path.Combine(programDir, "ini", "tab.xml")))
+                    Assert.Equal(DetailsXml(runtime), File.ReadAllText(Path.Combine(programDir, "ini", "details.xml")))
                     Assert.Equal(0, second.ExitCode)
                 End Using
                 Assert.False(first.HasExited)
