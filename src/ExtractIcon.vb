@@ -20,23 +20,21 @@ Public Class ExtractIcon
     Declare Function SHGetFileInfo Lib "shell32.dll" Alias "SHGetFileInfo" (ByVal sFile As String, ByVal dwAttribs As Int32, ByRef psfi As SHFILEINFO, ByVal cbFileInfo As Int32, ByVal uFlags As Int32) As Int32
 
     Function displayname(ByVal strpath As String) As String
-        Dim Ret As Integer, strname As String
-        Dim structfi As SHFILEINFO, StrFI As New SHFILEINFO, SizeFI As Int32, trimchar() As Char
+        Dim strname As String
+        Dim structfi As SHFILEINFO, SizeFI As Int32
         ' Sized to match SizeConst (260 and 80) so the structure marshals at its declared size.
         ReDim structfi.szDisplayName(259)
         ReDim structfi.szTypeName(79)
         SizeFI = Marshal.SizeOf(structfi)
-        Ret = SHGetFileInfo(strpath, 0, structfi, SizeFI, SHGFI_DISPLAYNAME)
+        SHGetFileInfo(strpath, 0, structfi, SizeFI, SHGFI_DISPLAYNAME)
         strname = New String(structfi.szDisplayName)
-        ReDim trimchar(0)
-        trimchar(0) = Chr(0)
         ' The name comes back padded with null chars up to 260, so they are trimmed. If the call
         ' fails the array stays all nulls and the result is an empty string.
-        displayname = strname.Trim(trimchar)
+        displayname = strname.Trim(Chr(0))
     End Function
 
     Public Function GetIcon(ByVal strPath As String, ByVal bSmall As Boolean) As IntPtr
-        Dim uFlags As Int32, SizeFi As Int32, structfi As SHFILEINFO, StrFI As New SHFILEINFO
+        Dim uFlags As Int32, SizeFi As Int32, structfi As SHFILEINFO
 
         ReDim structfi.szDisplayName(259)
         ReDim structfi.szTypeName(79)

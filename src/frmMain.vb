@@ -143,7 +143,7 @@ Public Class frmMain
         Dim decCharWidth As Single = 0
         Dim strExtension As String
         'Get the current left and top
-        Dim objTagContents As New TabTagContents
+        Dim objTagContents As TabTagContents
 
         Try
             ' Each tab keeps its own placement cursor (next Left, row Top, lowest bottom so far)
@@ -276,14 +276,13 @@ Public Class frmMain
         Dim objtab As TabPage
         Dim objControl As Windows.Forms.Control
         'set focus to corresponding textbox
-        Dim blnTabValid As Boolean = True
         Dim strCtrlName As String
 
         Try
             For Each objtab In tbcMain.TabPages
                 ' In a TabControl only the selected page is Visible, so the search is limited to
                 ' the tab in view.
-                If objtab.Visible = blnTabValid Then
+                If objtab.Visible Then
                     strCtrlName = CType(sender, System.Windows.Forms.PictureBox).Tag.ToString
                     For Each objControl In objtab.Controls
                         If TypeOf objControl Is TextBox Then
@@ -316,13 +315,12 @@ Public Class frmMain
     Private Sub IconDoubleClick(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim objtab As TabPage
         Dim objControl As Windows.Forms.Control
-        Dim blnTabValid As Boolean = True
         Dim strCtrlName As String
 
         Try
             Me.Cursor = Cursors.AppStarting
             For Each objtab In tbcMain.TabPages
-                If objtab.Visible = blnTabValid Then
+                If objtab.Visible Then
                     strCtrlName = CType(sender, System.Windows.Forms.PictureBox).Tag.ToString
                     For Each objControl In objtab.Controls
                         If TypeOf objControl Is TextBox Then
@@ -346,8 +344,6 @@ Public Class frmMain
     Private Sub lblKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
         Dim objtab As TabPage
         Dim objControl As Windows.Forms.Control
-        Dim blnTabValid As Boolean = True
-        Dim blnStat As Boolean = False
         Dim strCtrlName As String
 
         If e.KeyValue = Windows.Forms.Keys.Delete Then
@@ -355,28 +351,26 @@ Public Class frmMain
                 Me.Cursor = Cursors.WaitCursor
                 strCtrlName = CType(sender, System.Windows.Forms.TextBox).Name
                 For Each objtab In tbcMain.TabPages
-                    If objtab.Visible = blnTabValid Then
+                    If objtab.Visible Then
                         For Each objControl In objtab.Controls
                             If TypeOf objControl Is PictureBox Then
-                                If Not blnStat Then
-                                    ' Once the matching pair is removed, the code leaves at once.
-                                    ' The For Each over this same Controls collection must not
-                                    ' continue after it is modified.
-                                    If objControl.Tag.ToString = strCtrlName Then
-                                        objtab.Controls.Remove(objControl)
-                                        objtab.Controls.Remove(CType(sender, System.Windows.Forms.TextBox))
-                                        ' The shortcut will get removed from the special folder only if it is in the special folder
-                                        DeleteLink(CType(sender, System.Windows.Forms.TextBox).Tag.ToString.Trim)
-                                        objControl.Dispose()
-                                        CType(sender, System.Windows.Forms.TextBox).Dispose()
-                                        ' The details must be saved before RepopulateIcons,
-                                        ' because it rebuilds the tab from the stored details, not
-                                        ' from the controls on screen. Rebuilding also closes the
-                                        ' gap left by the removed item.
-                                        SaveDetails()
-                                        RepopulateIcons(objtab.TabIndex)
-                                        Exit Sub
-                                    End If
+                                ' Once the matching pair is removed, the code leaves at once.
+                                ' The For Each over this same Controls collection must not
+                                ' continue after it is modified.
+                                If objControl.Tag.ToString = strCtrlName Then
+                                    objtab.Controls.Remove(objControl)
+                                    objtab.Controls.Remove(CType(sender, System.Windows.Forms.TextBox))
+                                    ' The shortcut will get removed from the special folder only if it is in the special folder
+                                    DeleteLink(CType(sender, System.Windows.Forms.TextBox).Tag.ToString.Trim)
+                                    objControl.Dispose()
+                                    CType(sender, System.Windows.Forms.TextBox).Dispose()
+                                    ' The details must be saved before RepopulateIcons,
+                                    ' because it rebuilds the tab from the stored details, not
+                                    ' from the controls on screen. Rebuilding also closes the
+                                    ' gap left by the removed item.
+                                    SaveDetails()
+                                    RepopulateIcons(objtab.TabIndex)
+                                    Exit Sub
                                 End If
                             End If
                         Next
@@ -396,14 +390,13 @@ Public Class frmMain
     ''' closes. Either way, the details are saved first.
     ''' </summary>
     Private Sub frmMain_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-        Dim blnTaskDone As Boolean = True
         Dim strResult As DialogResult
         Try
             Me.Cursor = Cursors.WaitCursor
 
             ' btnApply is enabled only while the settings list differs from the tabs, so the
             ' prompt appears only for pending edits.
-            If btnApply.Enabled = blnTaskDone Then
+            If btnApply.Enabled Then
                 strResult = MessageBox.Show("Do you want to apply the changes you have made?", "Melberen-BookMark", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
                 If strResult = Windows.Forms.DialogResult.Yes Then
                     ApplyChanges()
@@ -413,7 +406,7 @@ Public Class frmMain
             End If
 
             SaveDetails()
-            If _closeClick = blnTaskDone Then
+            If _closeClick Then
                 Me.Hide()
                 e.Cancel = True
                 ' The flag is cleared so that a later Exit from the menu is not turned into a
@@ -478,9 +471,8 @@ Public Class frmMain
     End Sub
 
     Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim blnTaskDone As Boolean = True
         Try
-            If PrevInstance() = blnTaskDone Then
+            If PrevInstance() Then
                 ' The running copy keeps the tray; this one ends at once, before anything is loaded.
                 NotifyIcon1.Dispose()
                 End
@@ -568,13 +560,12 @@ Public Class frmMain
 
 
     Private Sub btnRemove_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnRemove.Click
-        Dim blnTaskDone As Boolean = True
         Try
             If lvwTabs.SelectedItems.Count > 0 Then
                 Dim tmpTabIndex As Integer = lvwTabs.SelectedItems(0).Index
                 ' A tab holding any PictureBox cannot be removed; CheckForItems finds the tab by
                 ' the item's Tag.
-                If CheckForItems(lvwTabs.SelectedItems(0).Tag.ToString) = blnTaskDone Then
+                If CheckForItems(lvwTabs.SelectedItems(0).Tag.ToString) Then
                     MessageBox.Show("The selected tab contains bookmarks. Please delete them before removing the tab", "Melberen-BookMark", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
                     Exit Sub
                 End If
@@ -704,7 +695,6 @@ Public Class frmMain
 
 
     Private Sub ApplyChanges()
-        Dim blnTaskDone As Boolean = True
         Try
             'Step 1: Write the startup entries
             If blnStartup <> chkStartup.Checked Then
@@ -764,7 +754,7 @@ Public Class frmMain
             Next
 
             'Rearrange - If there is a change or addition
-            If blnChange = blnTaskDone Then
+            If blnChange Then
                 ' VB array bounds are inclusive, so this holds Count + 1 pages; the extra last
                 ' slot is for tbpAdmin, which keeps the settings tab last.
                 Dim objTmpTab(lvwTabs.Items.Count) As TabPage
@@ -884,10 +874,9 @@ Public Class frmMain
     End Sub
 
     Public Function PrevInstance() As Boolean
-        Dim blnTaskDone As Boolean = True
         'Check if process is already running
         If UBound(System.Diagnostics.Process.GetProcessesByName(System.Diagnostics.Process.GetCurrentProcess.ProcessName)) > 0 Then
-            Return blnTaskDone
+            Return True
         End If
     End Function
 
