@@ -131,7 +131,7 @@ Public Class frmMain
 
 
     Public Sub PlaceIcon(ByVal strFilePath As String, ByVal intTabIndex As Integer)
-        Dim strAppIcon As Bitmap
+        Dim bmpAppIcon As Bitmap
         Dim gfxGraphics As Graphics
         Dim strCtrlName As String
         Dim objIcon As ExtractIcon
@@ -139,8 +139,8 @@ Public Class frmMain
         Dim ctrlText As New TextBox
 
         Dim sbTextBuilder As New System.Text.StringBuilder
-        Dim decCumulative As Single = 0
-        Dim decCharWidth As Single = 0
+        Dim sngCumulative As Single = 0
+        Dim sngCharWidth As Single = 0
         Dim strExtension As String
         'Get the current left and top
         Dim objTagContents As TabTagContents
@@ -155,14 +155,14 @@ Public Class frmMain
             mCurrentHeight = objTagContents.Height
 
             objIcon = New ExtractIcon
-            strAppIcon = Bitmap.FromHicon(objIcon.GetIcon(strFilePath, False))
+            bmpAppIcon = Bitmap.FromHicon(objIcon.GetIcon(strFilePath, False))
 
 
-            ctrlIcon.Image = strAppIcon
-            ctrlIcon.Width = strAppIcon.Width
-            ctrlIcon.Height = strAppIcon.Height
+            ctrlIcon.Image = bmpAppIcon
+            ctrlIcon.Width = bmpAppIcon.Width
+            ctrlIcon.Height = bmpAppIcon.Height
             'Check for Available width
-            If mCurrentLeft + strAppIcon.Width > mAvailableWidth Then
+            If mCurrentLeft + bmpAppIcon.Width > mAvailableWidth Then
                 mCurrentLeft = mLeftMargin
                 mCurrentTop = mCurrentHeight
             End If
@@ -195,7 +195,7 @@ Public Class frmMain
                 End If
             End If
 
-            Dim sbCtrl As SizeF
+            Dim sizChar As SizeF
 
             gfxGraphics = ctrlText.CreateGraphics()
             ' Characters are added one at a time while their measured widths sum to no more than
@@ -203,16 +203,16 @@ Public Class frmMain
             ' controls; names that fit get no tooltip.
             For intCtr As Integer = 0 To strDisplayName.Length - 1
                 'Calculate width of each character in the current font
-                sbCtrl = gfxGraphics.MeasureString(strDisplayName.Substring(intCtr, 1), ctrlText.Font)
-                decCharWidth = sbCtrl.Width
-                If decCumulative + decCharWidth > 60 Then
+                sizChar = gfxGraphics.MeasureString(strDisplayName.Substring(intCtr, 1), ctrlText.Font)
+                sngCharWidth = sizChar.Width
+                If sngCumulative + sngCharWidth > 60 Then
                     sbTextBuilder.Append("...")
                     ToolTip1.SetToolTip(ctrlText, strDisplayName)
                     ToolTip1.SetToolTip(ctrlIcon, strDisplayName)
                     Exit For
                 Else
                     sbTextBuilder.Append(strDisplayName.Substring(intCtr, 1))
-                    decCumulative = decCumulative + decCharWidth
+                    sngCumulative = sngCumulative + sngCharWidth
                 End If
             Next
             gfxGraphics.Dispose()
@@ -390,15 +390,15 @@ Public Class frmMain
     ''' closes. Either way, the details are saved first.
     ''' </summary>
     Private Sub frmMain_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-        Dim strResult As DialogResult
+        Dim dlgResult As DialogResult
         Try
             Me.Cursor = Cursors.WaitCursor
 
             ' btnApply is enabled only while the settings list differs from the tabs, so the
             ' prompt appears only for pending edits.
             If btnApply.Enabled Then
-                strResult = MessageBox.Show("Do you want to apply the changes you have made?", "Melberen-BookMark", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
-                If strResult = Windows.Forms.DialogResult.Yes Then
+                dlgResult = MessageBox.Show("Do you want to apply the changes you have made?", "Melberen-BookMark", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
+                If dlgResult = Windows.Forms.DialogResult.Yes Then
                     ApplyChanges()
                 Else
                     UndoChanges()
@@ -431,7 +431,7 @@ Public Class frmMain
         objRW = Nothing
     End Sub
 
-    Public Sub RepopulateIcons(ByVal TabIndex As Integer)
+    Public Sub RepopulateIcons(ByVal intTabIndex As Integer)
         Dim tmpIconDetails() As Common.IconDetails
         Dim intCtr As Integer
         Dim objRW As New XmlReadWrite
@@ -444,23 +444,23 @@ Public Class frmMain
             objTagContents.Top = SEPARATOR
             objTagContents.Height = 0
             'Because textbox does not accept - character
-            objTagContents.TIndex = tbcMain.TabPages(TabIndex).Text.Trim & TabIndex
+            objTagContents.TIndex = tbcMain.TabPages(intTabIndex).Text.Trim & intTabIndex
 
             If Not tmpIconDetails Is Nothing Then
                 ' Disposing each control also takes it off the page.
-                Do While tbcMain.TabPages(TabIndex).Controls.Count > 0
-                    tbcMain.TabPages(TabIndex).Controls(0).Dispose()
+                Do While tbcMain.TabPages(intTabIndex).Controls.Count > 0
+                    tbcMain.TabPages(intTabIndex).Controls(0).Dispose()
                 Loop
-                tbcMain.TabPages(TabIndex).Tag = objTagContents
+                tbcMain.TabPages(intTabIndex).Tag = objTagContents
                 For intCtr = 0 To UBound(tmpIconDetails)
-                    If tmpIconDetails(intCtr).TabIndex = TabIndex Then
+                    If tmpIconDetails(intCtr).TabIndex = intTabIndex Then
                         PlaceIcon(tmpIconDetails(intCtr).Path.Trim, tmpIconDetails(intCtr).TabIndex)
                     End If
                 Next
             Else
                 ' With nothing stored, only the layout tag is reset; the page's controls stay as
                 ' they are.
-                tbcMain.TabPages(TabIndex).Tag = objTagContents
+                tbcMain.TabPages(intTabIndex).Tag = objTagContents
             End If
         Catch ex As Exception
             MessageBox.Show("Error in populating the icons after deletion. Please restart the application", "Melberen-BookMark", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
