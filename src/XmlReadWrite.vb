@@ -4,9 +4,9 @@ Public Class XmlReadWrite
 
     ' Reads all of the icon details from xml file and places them into array
     Friend Sub ReadIconDetails(ByRef icons() As Common.IconDetails)
-        If Dir(Common.xmlPath & "\details.xml") <> "" Then
+        If Dir(Common.xmlPath & BACKSLASH & TABDETAILS) <> "" Then
             Dim r As XmlTextReader
-            r = New XmlTextReader(Common.xmlPath & "\details.xml")
+            r = New XmlTextReader(Common.xmlPath & BACKSLASH & TABDETAILS)
             r.WhitespaceHandling = WhitespaceHandling.None
 
             Do While r.Read
@@ -46,9 +46,9 @@ Public Class XmlReadWrite
     End Sub
 
     Public Sub ReadTabs(ByRef strArrTabs() As String, ByRef blnStartup As Boolean)
-        If Dir(Common.xmlPath & "\tab.xml") <> "" Then
+        If Dir(Common.xmlPath & BACKSLASH & TABHEADER) <> "" Then
             Dim r As XmlTextReader
-            r = New XmlTextReader(Common.xmlPath & "\tab.xml")
+            r = New XmlTextReader(Common.xmlPath & BACKSLASH & TABHEADER)
             r.WhitespaceHandling = WhitespaceHandling.None
 
             Do While r.Read
@@ -91,7 +91,7 @@ Public Class XmlReadWrite
         Dim w As XmlTextWriter
         Dim x As Integer
         Try
-            w = New XmlTextWriter(Common.xmlPath & "\tab.xml", Nothing)
+            w = New XmlTextWriter(Common.xmlPath & BACKSLASH & TABHEADER, Nothing)
             FormatXml(w)
             w.WriteStartDocument(True)
             w.WriteStartElement("Tab")
@@ -127,7 +127,7 @@ Public Class XmlReadWrite
         Dim ctrl As Control
         Dim x As Integer
         Try
-            w = New XmlTextWriter(Common.xmlPath & "\details.xml", Nothing)
+            w = New XmlTextWriter(Common.xmlPath & BACKSLASH & TABDETAILS, Nothing)
             FormatXml(w)
             w.WriteStartDocument(True)
             w.WriteStartElement("Programs")

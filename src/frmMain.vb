@@ -105,12 +105,12 @@ Public Class frmMain
                         ' after the last backslash. For "C:\a\b.lnk", InStrRev gives 5 and
                         ' Substring(5) gives "b.lnk". Mono hands dropped paths over with slashes,
                         ' which count as backslashes here.
-                        strLinkFileName = strSingleFilePath.Trim.Substring(InStrRev(strSingleFilePath.Trim.Replace("/", "\"), "\"))
+                        strLinkFileName = strSingleFilePath.Trim.Substring(InStrRev(strSingleFilePath.Trim.Replace("/", "\"), BACKSLASH))
                         ' The link is copied into Common.lnkPath under an 18-character timestamp
                         ' prefix (dd 2 + MM 2 + yyyy 4 + hh 2 + mm 2 + ss 2 + ffff 4). PlaceIcon
                         ' strips exactly 18 characters from .lnk display names, so the two must
                         ' stay the same length.
-                        strNewFilePath = Common.lnkPath & "\" & Format(Now, "ddMMyyyyhhmmssffff") & strLinkFileName
+                        strNewFilePath = Common.lnkPath & BACKSLASH & Format(Now, "ddMMyyyyhhmmssffff") & strLinkFileName
                         FileCopy(strSingleFilePath, strNewFilePath)
                         ' From here on the bookmark points at the copy in lnkPath, which is the
                         ' only place DeleteLink will delete from.
@@ -909,8 +909,8 @@ Public Class frmMain
             strExtension = strFilePath.Substring(strFilePath.Length - 4)
             If strExtension.ToLower = ".lnk" Then
                 If File.Exists(strFilePath) Then
-                    strFileName = strFilePath.Substring(InStrRev(strFilePath, "\"))
-                    If (Common.lnkPath & "\" & strFileName).ToLower = strFilePath.ToLower Then
+                    strFileName = strFilePath.Substring(InStrRev(strFilePath, BACKSLASH))
+                    If (Common.lnkPath & BACKSLASH & strFileName).ToLower = strFilePath.ToLower Then
                         File.Delete(strFilePath)
                     End If
                 End If
