@@ -24,7 +24,7 @@ Public Class frmAddEdit
 
             'reset the message
             setErrMsg("")
-            'Raise the event to other forms. Excel the name for new tab.
+            'Raise the event to other forms with the name for the new tab.
             RaiseEvent NewName(txtName.Text.Trim)
 
             'Close the window

@@ -702,7 +702,7 @@ Public Class frmMain
                 blnStartup = chkStartup.Checked
             End If
 
-            'Setp 2: Rename tabs based on listview
+            'Step 2: Rename tabs based on listview
             'rearrange and/or delete tabs
             'Delete scan
             Dim blnDeleted As Boolean
